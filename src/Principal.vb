@@ -347,6 +347,12 @@ Public Class Principal
 
     Private Sub Subir_Archivo(ByVal _Archivo As String, ByVal _DirectorioL As String, ByVal _DirectorioR As String)
 
+        Dim _DirNetwork As String = "http://updates.example/FxUpdate/"
+
+        Dim Ubicacion_Http As String = (_DirNetwork + _DirectorioR + _Archivo).Replace("\", "/")
+        Dim Ubicacion_Pc As String = (_dir + _DirectorioL + _Archivo).Replace("\", "/")
+
+        My.Computer.Network.UploadFile(Ubicacion_Pc, New Uri(Ubicacion_Http))
     End Sub
 
     Private Function Bajar_Archivo(ByVal _Archivo As String, ByVal _DirectorioL As String, ByVal _DirectorioR As String) As Boolean
@@ -376,6 +382,11 @@ Public Class Principal
 
     Private Sub Eliminar_Archivo_Servidor(ByVal _Archivo As String, ByVal _DirectorioR As String)
 
+        Dim _DirNetwork As String = "http://updates.example/FxUpdate/"
+
+        Dim _Request As WebRequest = WebRequest.Create((_DirNetwork + _DirectorioR + _Archivo).Replace("\", "/"))
+        _Request.Method = "DELETE"
+        _Request.GetResponse().Close()
     End Sub
 
     Private Sub B_Bajar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles B_Bajar.Click
