@@ -170,7 +170,6 @@ Module Funciones
 
         procAGRO = Process.GetProcessesByName("AGROFX")
         For Each proc In procAGRO
-            _Return = False
             If MsgBox("Debe Cerrar " + proc.ProcessName + " Antes de Continuar", MsgBoxStyle.YesNo, "Cerrar?") = MsgBoxResult.Yes Then
                 proc.Kill()
             Else

@@ -99,5 +99,12 @@ Public Class Actualizacion
             Assert.True(FX.WaitForExit(5000))
             Assert.True(Ventana.Mensaje.Visible)
         End Using
+
+        File.Copy("/bin/sleep", Path.Combine(Carpeta, "AGROFX"), True)
+        Dim AGROFX As Process = Process.Start(Path.Combine(Carpeta, "AGROFX"), "60")
+        Dim Cerrados As Boolean
+        Assert.Equal({"Debe Cerrar AGROFX Antes de Continuar"}, Responder("Yes", Sub() Cerrados = Funciones.Cerrar_FX()))
+        Assert.True(Cerrados)
+        Assert.True(AGROFX.WaitForExit(5000))
     End Sub
 End Class
