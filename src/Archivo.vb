@@ -46,7 +46,7 @@ Public Class Archivo
     End Property
     Public ReadOnly Property p_Hash() As String
         Get
-            Dim fi As New FileStream(miPathArchivo, FileMode.Open)
+            Dim fi As New FileStream(miPathArchivo, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
 
             Return Me.getHash(fi, New MD5CryptoServiceProvider)
         End Get

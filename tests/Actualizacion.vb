@@ -21,10 +21,13 @@ Public Class Actualizacion
 
     <Fact>
     Public Sub Analizar_lista_lo_nuevo_lo_cambiado_y_lo_que_subir()
-        Preparar_Arbol("ANALISIS")
+        Dim Carpeta As String = Preparar_Arbol("ANALISIS")
         Using Ventana As New Principal
             Ventana.Show()
-            Ventana.B_Analizar.PerformClick()
+            'Un archivo que otro programa tiene abierto para leer igual se compara
+            Using Abierto As New FileStream(Path.Combine(Carpeta, "Reportes", "Igual.rpt"), FileMode.Open, FileAccess.Read, FileShare.Read)
+                Ventana.B_Analizar.PerformClick()
+            End Using
             Assert.Equal({"Cambiado.rpt Actualizar", "Lib.dll Descargar", "FX.exe Descargar", "Especial.rpt Descargar", "Propio.rpt Subir"}, Filas())
             Assert.Equal("Descargar    4 Archivos", Ventana.B_Bajar.Text)
             Assert.True(Ventana.B_Bajar.Enabled)
