@@ -475,10 +475,12 @@ Public Class Principal
         Dim _Dr As DataRow
         Dim script As String
         For Each _Dr In Listado.Rows
-            script = My.Computer.FileSystem.ReadAllText(_dir + "Script_SQL\" + _Dr("nombre"))
-            Call Ejecuta_Sql(script)
-            My.Computer.FileSystem.DeleteFile(_dir + "Script_SQL\" + _Dr("nombre"), Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin)
-            _Dr("Accion") = "OK"
+            If _Dr("Accion") = "Ejecutar" Then
+                script = My.Computer.FileSystem.ReadAllText(_dir + "Script_SQL\" + _Dr("nombre"))
+                Call Ejecuta_Sql(script)
+                My.Computer.FileSystem.DeleteFile(_dir + "Script_SQL\" + _Dr("nombre"), Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin)
+                _Dr("Accion") = "OK"
+            End If
 
         Next
         B_Ejecutar_SQL.Enabled = False

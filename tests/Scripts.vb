@@ -27,20 +27,23 @@ Public Class Scripts
         Dim Carpeta As String = Preparar("SCRIPTS")
         Escribir(Servidor("Carpeta_Clientes/SCRIPTS/Script_SQL"), "x.sql", "UPDATE INT_Configuracion SET Licenciado_a = 'Nuevo Cliente'")
         Escribir(Servidor("Carpeta_Clientes/SCRIPTS/Script_SQL"), "y.sql", "SELECT 1")
+        Escribir(Servidor("Carpeta_Clientes/SCRIPTS/Script_SQL"), "w.sql", "SELECT 2")
         Escribir(Servidor("ReportesSTD"), "r.rpt", "r")
         Using Ventana As New Principal
             Ventana.Show()
             Ventana.B_Analizar.PerformClick()
-            Assert.Equal({"x.sql Descargar", "y.sql Descargar"}, Filas())
-            Assert.Equal("Descargar    2 Archivos", Ventana.B_Bajar.Text)
+            Assert.Equal({"w.sql Descargar", "x.sql Descargar", "y.sql Descargar"}, Filas())
+            Assert.Equal("Descargar    3 Archivos", Ventana.B_Bajar.Text)
 
+            'w.sql ya no esta en el servidor: su descarga falla y no se ejecuta
+            File.Delete(Servidor("Carpeta_Clientes/SCRIPTS/Script_SQL/w.sql"))
             Ventana.B_Bajar.PerformClick()
-            Assert.Equal({"x.sql Ejecutar", "y.sql Ejecutar"}, Filas())
+            Assert.Equal({"w.sql Error", "x.sql Ejecutar", "y.sql Ejecutar"}, Filas())
             Assert.Empty(Directory.GetFiles(Servidor("Carpeta_Clientes/SCRIPTS/Script_SQL")))
             Assert.Equal("SELECT 1", File.ReadAllText(Path.Combine(Carpeta, "Script_SQL", "y.sql")))
 
             Ventana.B_Ejecutar_SQL.PerformClick()
-            Assert.Equal({"x.sql OK", "y.sql OK"}, Filas())
+            Assert.Equal({"w.sql Error", "x.sql OK", "y.sql OK"}, Filas())
         End Using
         Assert.Equal("Nuevo Cliente", Funciones.Trae_Sql("SELECT Licenciado_a FROM INT_Configuracion").Rows(0)(0))
     End Sub
