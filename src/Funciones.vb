@@ -31,7 +31,7 @@ Module Funciones
         Dim _buscado = ""
         Dim files As System.Collections.ObjectModel.ReadOnlyCollection(Of String)
 
-        files = My.Computer.FileSystem.GetFiles("C:\", FileIO.SearchOption.SearchAllSubDirectories, _Archivo)
+        files = Buscar_En_Carpeta("C:\", _Archivo)
 
         Select Case files.Count
             Case 0
@@ -44,6 +44,19 @@ Module Funciones
 
         Return _buscado
 
+    End Function
+
+    'Como GetFiles con SearchAllSubDirectories, pero salta las carpetas que el usuario no puede leer
+    Private Function Buscar_En_Carpeta(ByVal _Carpeta As String, ByVal _Archivo As String) As System.Collections.ObjectModel.ReadOnlyCollection(Of String)
+        Dim _Encontrados As New List(Of String)
+        Try
+            _Encontrados.AddRange(My.Computer.FileSystem.GetFiles(_Carpeta, FileIO.SearchOption.SearchTopLevelOnly, _Archivo))
+            For Each _Subcarpeta As String In My.Computer.FileSystem.GetDirectories(_Carpeta)
+                _Encontrados.AddRange(Buscar_En_Carpeta(_Subcarpeta, _Archivo))
+            Next
+        Catch ex As UnauthorizedAccessException
+        End Try
+        Return _Encontrados.AsReadOnly
     End Function
 
     Public Sub Leer_conexiones()
@@ -118,14 +131,15 @@ Module Funciones
         Try
 
             Dim cm As SqlCommand
-            Dim Str_tabla As New SqlConnection(Str_Conexion)
+            Using Str_tabla As New SqlConnection(Str_Conexion)
 
-            cm = New SqlCommand(_String, Str_tabla)
-            Dim oAdapter As New SqlDataAdapter(cm)
+                cm = New SqlCommand(_String, Str_tabla)
+                Dim oAdapter As New SqlDataAdapter(cm)
 
-            Str_tabla.Open()
-            oAdapter.Fill(dt)
-            Str_tabla.Close()
+                Str_tabla.Open()
+                oAdapter.Fill(dt)
+                Str_tabla.Close()
+            End Using
 
         Catch ex As Exception
             MsgBox("Trae SQL : " & ex.Message)
