@@ -151,14 +151,15 @@ Module Funciones
     Public Sub Ejecuta_Sql(ByVal _String As String)
 
         Try
-            Dim Str_tabla As New SqlConnection(Str_Conexion)
-            Dim command As New SqlClient.SqlCommand
-            command.Connection = Str_tabla
-            command.CommandText = _String
+            Using Str_tabla As New SqlConnection(Str_Conexion)
+                Dim command As New SqlClient.SqlCommand
+                command.Connection = Str_tabla
+                command.CommandText = _String
 
-            Str_tabla.Open()
-            command.ExecuteNonQuery()
-            Str_tabla.Close()
+                Str_tabla.Open()
+                command.ExecuteNonQuery()
+                Str_tabla.Close()
+            End Using
 
 
         Catch ex As Exception
