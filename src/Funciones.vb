@@ -131,14 +131,14 @@ Module Funciones
         Try
 
             Dim cm As SqlCommand
-            Using Str_tabla As New SqlConnection(Str_Conexion)
+            Using Conexion As New SqlConnection(Str_Conexion)
 
-                cm = New SqlCommand(_String, Str_tabla)
+                cm = New SqlCommand(_String, Conexion)
                 Dim oAdapter As New SqlDataAdapter(cm)
 
-                Str_tabla.Open()
+                Conexion.Open()
                 oAdapter.Fill(dt)
-                Str_tabla.Close()
+                Conexion.Close()
             End Using
 
         Catch ex As Exception
@@ -151,14 +151,14 @@ Module Funciones
     Public Sub Ejecuta_Sql(ByVal _String As String)
 
         Try
-            Using Str_tabla As New SqlConnection(Str_Conexion)
+            Using Conexion As New SqlConnection(Str_Conexion)
                 Dim command As New SqlClient.SqlCommand
-                command.Connection = Str_tabla
+                command.Connection = Conexion
                 command.CommandText = _String
 
-                Str_tabla.Open()
+                Conexion.Open()
                 command.ExecuteNonQuery()
-                Str_tabla.Close()
+                Conexion.Close()
             End Using
 
 
