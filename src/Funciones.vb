@@ -104,23 +104,23 @@ Module Funciones
     End Function
 
     Public Function traerNombresConexion(ByVal directorio_de_trabajo As String) As ArrayList
-        Dim miRaider As StreamReader
+        Dim miLector As StreamReader
         Dim Linea As String
         Dim mibool As Boolean
         Dim nombres_conexiones As New ArrayList
 
         If Not File.Exists(directorio_de_trabajo & "\conexiones.ini") Then Return nombres_conexiones
 
-        miRaider = New StreamReader(directorio_de_trabajo & "\conexiones.ini")
+        miLector = New StreamReader(directorio_de_trabajo & "\conexiones.ini")
         mibool = True
-        While (miRaider.Peek) <> -1
-            Linea = miRaider.ReadLine
+        While (miLector.Peek) <> -1
+            Linea = miLector.ReadLine
             If Mid(Linea, 1, 1) = "[" Then
                 nombres_conexiones.Add(Mid(Linea, 2, Linea.Length - 2))
 
             End If
         End While
-        miRaider.Close()
+        miLector.Close()
         Return nombres_conexiones
 
     End Function
