@@ -106,13 +106,11 @@ Module Funciones
     Public Function traerNombresConexion(ByVal directorio_de_trabajo As String) As ArrayList
         Dim miLector As StreamReader
         Dim Linea As String
-        Dim mibool As Boolean
         Dim nombres_conexiones As New ArrayList
 
         If Not File.Exists(directorio_de_trabajo & "\conexiones.ini") Then Return nombres_conexiones
 
         miLector = New StreamReader(directorio_de_trabajo & "\conexiones.ini")
-        mibool = True
         While (miLector.Peek) <> -1
             Linea = miLector.ReadLine
             If Mid(Linea, 1, 1) = "[" Then
